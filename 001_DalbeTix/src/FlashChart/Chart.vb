@@ -3,7 +3,7 @@ Public Class Chart
 
 #Region "Properties"
     ''' <summary>
-    ''' Path of the template file currently loaded into FC. It is empty until the i setter writes
+    ''' Path of the template file currently loaded into FC. It is empty until the ChartType setter writes
     ''' one, and it is deleted when the next template replaces it.
     ''' </summary>
     Private _sTempFilename As String = ""
@@ -110,7 +110,7 @@ Public Class Chart
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property i() As Charts
+    Public Property ChartType() As Charts
         Get
             Return _Chart
         End Get
@@ -276,7 +276,7 @@ Public Class Chart
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub cbInstallFlashActiveX_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cbInstallFlashActiveX_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbInstallFlashActiveX.Click
         Dim myResources As Resources.ResourceManager = My.Resources.FlashActiveX.ResourceManager
         myResources.IgnoreCase = True
 
@@ -360,6 +360,19 @@ Public Class Chart
 
 #Region "Methods Helper"
 
+    ''' <summary>
+    ''' The request string that the player's CallFunction takes: an external-interface invoke of
+    ''' functionName with each argument as an escaped string. Arguments that are Nothing are left
+    ''' out.
+    ''' </summary>
+    Private Function FlashCall(ByVal functionName As String, ByVal arguments As String()) As String
+        Dim sRequest As String = "<invoke name=""" & functionName & """ returntype=""xml""><arguments>"
+        For Each argument As String In arguments
+            If argument IsNot Nothing Then sRequest &= "<string>" & System.Security.SecurityElement.Escape(argument) & "</string>"
+        Next
+        Return sRequest & "</arguments></invoke>"
+    End Function
+
     Public Function ConvertFileToString(ByVal Path As String) As String
         ' FileMode.Open throws if the file does not exist.
         Dim stream As New System.IO.FileStream(Path, IO.FileMode.Open)
@@ -379,7 +392,7 @@ Public Class Chart
 
 #Region "PictureBox1"
 
-    Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub PictureBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
         Try
             ' Failures to open the page are ignored.
             System.Diagnostics.Process.Start("http://get.adobe.com/flashplayer/")

@@ -12,6 +12,13 @@ Public Class TCPSession
     Private _oTCPClient As TcpClient
     Private _caller As WelsaLio
 
+    Public Sub New(ByVal caller As WelsaLio, ByVal client As TcpClient)
+        _caller = caller
+        _oTCPClient = client
+        _clientSocket = client.Client
+        _Stream = client.GetStream()
+    End Sub
+
     Public Sub ProcessRequest()
         Try
             Dim oBinaryFormatter As New BinaryFormatter

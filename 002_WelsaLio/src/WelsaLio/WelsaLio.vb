@@ -117,6 +117,49 @@ Public Class WelsaLio
         Timer2.Interval = 60000 * 10
     End Sub
 
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        colCustomMachineAlarms = Utility.DeSerializeCustomAlarmSettings(My.Settings.CustomMachineAlarms)
+
+        Try
+            tcpListenerLocal = New TcpListener(New IPEndPoint(Utility.GetIPAddressByMachineName(Environment.MachineName, Utility.IPAddressPreference.IPv4ElseIPv6Any), 24857))
+            tcpListenerLocal.Start()
+            thrdListenerLocal = New Thread(AddressOf TCPListenLocal)
+            thrdListenerLocal.IsBackground = True
+            thrdListenerLocal.Start()
+        Catch ex As Exception
+            evlMain.WriteEntry("TCPListenLocal exception " & ex.ToString)
+        End Try
+
+        thrdHistoryProcess = New Thread(AddressOf HistoryProcess)
+        thrdHistoryProcess.IsBackground = True
+        thrdHistoryProcess.Start()
+        thrdForwarder = New Thread(AddressOf Forwarder)
+        thrdForwarder.IsBackground = True
+        thrdForwarder.Start()
+        thrdProcessAlarms = New Thread(AddressOf ProcessAlarms)
+        thrdProcessAlarms.IsBackground = True
+        thrdProcessAlarms.Start()
+        thrdMachineSend = New Thread(AddressOf SendMachineHistoryToApp)
+        thrdMachineSend.IsBackground = True
+        thrdMachineSend.Start()
+
+        Timer1.Enabled = True
+        Timer2.Enabled = True
+
+        ' The first check and the first enterprise configuration run on their own threads, so the
+        ' start is not held up by them.
+        timer1Thread = New Thread(AddressOf CheckHardware)
+        timer1Thread.IsBackground = True
+        timer1Thread.Start()
+        If My.Settings.EnterpriseAddress <> "" Then
+            timer2Thread = New Thread(AddressOf GetConfigFromEnterprise)
+            timer2Thread.IsBackground = True
+            timer2Thread.Start()
+        End If
+
+        evlMain.WriteEntry("Evlarel SMART Monitor Started.")
+    End Sub
+
     Protected Overrides Sub OnPause()
         MyBase.OnPause()
         evlMain.WriteEntry("Evlarel SMART Monitor Paused.")
