@@ -89,7 +89,6 @@ Partial Public Class frmSelneVikMain
             g.DrawImage(bmpFromSmall, New Rectangle(0, 0, 128, 128), New Rectangle(0, 0, bmpFromSmall.Width, bmpFromSmall.Height), GraphicsUnit.Pixel)
             g.Dispose()
             ilLargeImages.Images.Add(bmpLarge)
-            bmpLarge.Dispose()
             ' Do the same for the small icons
             Dim bmpSmall As Bitmap = New Bitmap(16, 16)
             g = Graphics.FromImage(bmpSmall)
@@ -97,7 +96,6 @@ Partial Public Class frmSelneVikMain
             g.DrawImage(bmpFromSmall, New Rectangle(0, 0, 16, 16), New Rectangle(0, 0, bmpFromSmall.Width, bmpFromSmall.Height), GraphicsUnit.Pixel)
             g.Dispose()
             ilSmallImages.Images.Add(bmpSmall)
-            bmpSmall.Dispose()
             g.Dispose()
             bmpFromSmall.Dispose()
         Next
