@@ -34,9 +34,9 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend Shared ReadOnly Property alarm() As Byte()
+        Friend Shared ReadOnly Property alarm() As System.IO.UnmanagedMemoryStream
             Get
-                Return CType(ResourceManager.GetObject("alarm"), Byte())
+                Return ResourceManager.GetStream("alarm")
             End Get
         End Property
 
