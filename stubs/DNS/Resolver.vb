@@ -77,8 +77,8 @@ Namespace DNS
                     Dim answer As New Answer
                     answer.Domain = record.DomainName.Value
                     answer.Type = CType(CInt(record.RecordType), DnsType)
-                    ' ToString gives name, TTL, class, type and data, separated by tabs.
-                    answer.Data = record.ToString(0).Split(New Char() {ControlChars.Tab}, 5)(4).Trim()
+                    ' ToString gives name, TTL, class, type and data, separated by spaces.
+                    answer.Data = record.ToString(0).Split(New Char() {" "c}, 5)(4).Trim()
                     response.Answers.Add(answer)
                 Next
             Next
