@@ -50,7 +50,7 @@ Public Class frmCustomAlarmSetting
             Catch ex As Exception
             End Try
         End If
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub frmCustomAlarmSetting_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -73,7 +73,7 @@ Public Class frmCustomAlarmSetting
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         ' Cancel does not undo an earlier Use Defaults removal.
-        Me.Hide()
+        Me.Close()
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click

@@ -148,6 +148,7 @@ Partial Class frmSettings
         Me.txtPing.Name = "txtPing"
         Me.txtPing.TabIndex = 6
         Me.txtPing.Multiline = True
+        Me.txtPing.AcceptsReturn = True
         Me.txtPing.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtPing.Location = New System.Drawing.Point(12, 226)
         Me.txtPing.Size = New System.Drawing.Size(440, 56)
@@ -164,6 +165,7 @@ Partial Class frmSettings
         Me.txtWeb.Name = "txtWeb"
         Me.txtWeb.TabIndex = 7
         Me.txtWeb.Multiline = True
+        Me.txtWeb.AcceptsReturn = True
         Me.txtWeb.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtWeb.Location = New System.Drawing.Point(12, 310)
         Me.txtWeb.Size = New System.Drawing.Size(440, 56)
@@ -180,6 +182,7 @@ Partial Class frmSettings
         Me.txtProcess.Name = "txtProcess"
         Me.txtProcess.TabIndex = 8
         Me.txtProcess.Multiline = True
+        Me.txtProcess.AcceptsReturn = True
         Me.txtProcess.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtProcess.Location = New System.Drawing.Point(12, 394)
         Me.txtProcess.Size = New System.Drawing.Size(440, 56)
