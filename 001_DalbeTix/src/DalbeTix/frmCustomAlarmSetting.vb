@@ -13,7 +13,7 @@ Public Class frmCustomAlarmSetting
     Private ItemRemoved As Boolean = False
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        ' With no machine or alarm ID, OK returns before Hide, so the dialog stays open.
+        ' With no machine or alarm ID, OK returns before Close, so the dialog stays open.
         If MachineName = "" Then Return
         If AlarmUniqueID = "" Then Return
         Try
