@@ -23,9 +23,6 @@ Namespace DNS
 
     Public Enum DnsClass
         [IN] = 1
-        CH = 3
-        HS = 4
-        ANY = 255
     End Enum
 
     Public Class Question
@@ -49,7 +46,6 @@ Namespace DNS
     End Class
 
     Public Class Answer
-        Public Domain As String
         Public Type As DnsType
         ''' <summary>The record's data as text, "192.0.2.1" or "10 mail.example." say.</summary>
         Public Data As String
@@ -75,7 +71,6 @@ Namespace DNS
                 Dim result As IDnsQueryResponse = client.Query(question.Domain, CType(question.Type, QueryType), CType(question.Class, QueryClass))
                 For Each record As Protocol.DnsResourceRecord In result.Answers
                     Dim answer As New Answer
-                    answer.Domain = record.DomainName.Value
                     answer.Type = CType(CInt(record.RecordType), DnsType)
                     ' ToString gives name, TTL, class, type and data, separated by spaces.
                     answer.Data = record.ToString(0).Split(New Char() {" "c}, 5)(4).Trim()

@@ -46,12 +46,6 @@ Namespace System.Management
 
         Friend ReadOnly Items As New List(Of ManagementObject)
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Items.GetEnumerator()
         End Function

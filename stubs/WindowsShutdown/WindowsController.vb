@@ -4,10 +4,7 @@
 Namespace DalbeTix.WindowsShutdown
 
     Public Enum RestartOptions
-        LogOff
-        PowerOff
         Reboot
-        ShutDown
     End Enum
 
     Public Class WindowsController
