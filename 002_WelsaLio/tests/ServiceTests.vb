@@ -25,9 +25,9 @@ Public Class ServiceTests
         Dim svc = NewService()
         Try
             StartService(svc)
-            Assert.True(WaitFor(Function() received.Count > 0))
-            Assert.Equal(Environment.MachineName, received(0).MachineName)
-            Assert.Contains("0,10,Spin Retry Count,Pre-Failure|", received(0).AlarmFingerprint)
+            Assert.True(WaitFor(Function() Items(received).Length > 0))
+            Assert.Equal(Environment.MachineName, Items(received)(0).MachineName)
+            Assert.Contains("0,10,Spin Retry Count,Pre-Failure|", Items(received)(0).AlarmFingerprint)
             Invoke(svc, "OnPause")
             Invoke(svc, "OnContinue")
         Finally
@@ -136,12 +136,12 @@ Public Class ServiceTests
         Try
             StartService(svc)
             Dim me_ As String = Environment.MachineName
-            Assert.True(WaitFor(Function() svc.colMachines.Contains(me_) AndAlso received.Count = 1))
+            Assert.True(WaitFor(Function() svc.colMachines.Contains(me_) AndAlso Items(received).Length = 1))
 
             Command("CHECKNOW")
-            Assert.True(WaitFor(Function() received.Count = 2))
+            Assert.True(WaitFor(Function() Items(received).Length = 2))
             Command("GETMACHINECOLLECTION", me_)
-            Assert.True(WaitFor(Function() received.Count = 4))
+            Assert.True(WaitFor(Function() Items(received).Length = 4))
 
             Command("HIDESON", me_)
             Command("IGNOREALARMSON", me_)
@@ -167,8 +167,8 @@ Public Class ServiceTests
             Command("CUSTOMMACHINEALARMS", sAlarms)
             Assert.Equal(sAlarms, Command("GETCUSTOMMACHINEALARMS")("CUSTOMMACHINEALARMS"))
             Command("CHECKNOW")
-            Assert.True(WaitFor(Function() received.Count = 5))
-            Assert.Equal("Advisory", Attribute(received(4), "CPU").Status)
+            Assert.True(WaitFor(Function() Items(received).Length = 5))
+            Assert.Equal("Advisory", Attribute(Items(received)(4), "CPU").Status)
 
             Command("REMOVEMACHINE", me_)
             Assert.False(svc.colMachines.Contains(me_))
@@ -229,9 +229,9 @@ Public Class ServiceTests
                 forwarded.Clear()
                 svc.CheckHardware()
                 Dim expected As Integer = If(sSwitches = "Advisory", 1, 2)
-                Assert.True(WaitFor(Function() forwarded.Count = expected AndAlso svc.colForwardHistoryItems.Count = 0))
+                Assert.True(WaitFor(Function() Items(forwarded).Length = expected AndAlso svc.colForwardHistoryItems.Count = 0))
                 Threading.Thread.Sleep(1500)
-                Assert.Equal(expected, forwarded.Count)
+                Assert.Equal(expected, Items(forwarded).Length)
             Next
         Finally
             enterprise.Stop()
@@ -250,15 +250,15 @@ Public Class ServiceTests
         Try
             svc.CheckHardware()
             svc.AddHistoryItem(CType(svc.colInboundHistoryItems(1), HistoryItem))
-            Assert.True(WaitFor(Function() mails.Count = 1))
-            Assert.Contains("ALARM MESSAGE PRE-FAILURE", mails(0))
-            Assert.Contains("Physical drive 0 attribute 10 Spin Retry Count PRE-FAILURE", mails(0))
+            Assert.True(WaitFor(Function() Items(mails).Length = 1))
+            Assert.Contains("ALARM MESSAGE PRE-FAILURE", Items(mails)(0))
+            Assert.Contains("Physical drive 0 attribute 10 Spin Retry Count PRE-FAILURE", Items(mails)(0))
 
             My.Settings.AlarmOnNoContact = True
             My.Settings.NoContactAlarmMinutes = 0
             Invoke(svc, "CalcAlarmsForAllMachines")
-            Assert.True(WaitFor(Function() mails.Count = 2))
-            Assert.Contains("Machine not reporting notification", mails(1))
+            Assert.True(WaitFor(Function() Items(mails).Length = 2))
+            Assert.Contains("Machine not reporting notification", Items(mails)(1))
         Finally
             smtp.Stop()
         End Try

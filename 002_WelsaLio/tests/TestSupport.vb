@@ -96,6 +96,13 @@ Public Module TestSupport
         Return listener
     End Function
 
+    ''' <summary>What a peer thread has collected so far, read under its lock.</summary>
+    Public Function Items(Of T)(ByVal list As List(Of T)) As T()
+        SyncLock list
+            Return list.ToArray()
+        End SyncLock
+    End Function
+
     Public Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal seconds As Integer = 30) As Boolean
         Dim until As Date = Now.AddSeconds(seconds)
         Do Until condition()
