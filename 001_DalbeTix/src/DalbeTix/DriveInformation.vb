@@ -76,28 +76,25 @@ Public Class DriveInformation
             End If
         Next
 
-        ' The SMART instances are named after the disk's PNP device id, with "_0" appended.
-        Try
-            For Each obj As ManagementObject In Query("\root\WMI", "SELECT * FROM MSStorageDriver_FailurePredictData")
-                Try
-                    Dim disk As PhysicalDisk = FindDisk(dictPNP, "" & obj("InstanceName"))
-                    If disk IsNot Nothing Then disk.SMARTData = CType(obj("VendorSpecific"), Byte())
-                Catch ex As Exception
-                End Try
-            Next
-        Catch ex As Exception
-        End Try
-
-        Try
-            For Each obj As ManagementObject In Query("\root\WMI", "SELECT * FROM MSStorageDriver_FailurePredictThresholds")
-                Try
-                    Dim disk As PhysicalDisk = FindDisk(dictPNP, "" & obj("InstanceName"))
-                    If disk IsNot Nothing Then disk.SMARTThreasholds = CType(obj("VendorSpecific"), Byte())
-                Catch ex As Exception
-                End Try
-            Next
-        Catch ex As Exception
-        End Try
+        ' The SMART instances are named after the disk's PNP device id, with "_0" appended. The
+        ' data and the thresholds come from two classes, each queried in its own Try.
+        For Each sClass As String In New String() {"MSStorageDriver_FailurePredictData", "MSStorageDriver_FailurePredictThresholds"}
+            Try
+                For Each obj As ManagementObject In Query("\root\WMI", "SELECT * FROM " & sClass)
+                    Try
+                        Dim disk As PhysicalDisk = FindDisk(dictPNP, "" & obj("InstanceName"))
+                        If disk Is Nothing Then Continue For
+                        If sClass.EndsWith("Data") Then
+                            disk.SMARTData = CType(obj("VendorSpecific"), Byte())
+                        Else
+                            disk.SMARTThreasholds = CType(obj("VendorSpecific"), Byte())
+                        End If
+                    Catch ex As Exception
+                    End Try
+                Next
+            Catch ex As Exception
+            End Try
+        Next
 
         For Each disk As PhysicalDisk In PhysicalDiskItems
             Try
