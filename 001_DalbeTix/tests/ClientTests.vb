@@ -42,10 +42,36 @@ Public Class ClientTests
         Assert.Equal("Evlarel SMART Monitor", frm.NotifyIcon1.Text)
         Assert.Equal(5, frm.ilSmallImages.Images.Count)
         Assert.Equal(16, frm.Icon.Width)
-        frm.WindowState = FormWindowState.Minimized
-        Invoke(frm, "RestoreToolStripMenuItem_Click", Nothing, EventArgs.Empty)
-        Assert.Equal(FormWindowState.Normal, frm.WindowState)
+        ' In the tray the window is hidden; Restore, a double-click on the icon and a click on the balloon bring it back.
+        For Each sHandler As String In {"RestoreToolStripMenuItem_Click", "NotifyIcon1_DoubleClick", "NotifyIcon1_BalloonTipClicked"}
+            frm.Hide()
+            frm.NotifyIcon1.Visible = True
+            Invoke(frm, sHandler, Nothing, EventArgs.Empty)
+            Assert.True(frm.Visible)
+            Assert.False(frm.NotifyIcon1.Visible)
+            Assert.Equal(FormWindowState.Normal, frm.WindowState)
+        Next
         frm.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub StartingWithMinGoesOnToStartTheService()
+        ' The program itself, with the service installed and stopped: a start that hangs never starts it.
+        Environment.SetEnvironmentVariable("WMI_REPOSITORY", SampleRepository)
+        Dim controller As New ServiceProcess.ServiceController With {.ServiceName = "SelneVik"}
+        Dim sInstall As String = """" & Path.Combine(Application.StartupPath, "Service/InstallUtil.exe") & """ """ & Path.Combine(Application.StartupPath, "Service/WelsaLio.exe") & """"
+        Diagnostics.Process.Start("mono", sInstall).WaitForExit()
+        Dim client = Diagnostics.Process.Start("mono", """" & Path.Combine(Application.StartupPath, "SelneVik.exe") & """ -min")
+        Try
+            Dim until As Date = Now.AddSeconds(60)
+            Do Until controller.Status = ServiceProcess.ServiceControllerStatus.Running OrElse Now > until
+                Threading.Thread.Sleep(200)
+            Loop
+            Assert.Equal(ServiceProcess.ServiceControllerStatus.Running, controller.Status)
+        Finally
+            client.Kill()
+            Diagnostics.Process.Start("mono", sInstall & " /u").WaitForExit()
+        End Try
     End Sub
 
     <Fact>

@@ -100,15 +100,10 @@ Partial Public Class frmSelneVikMain
             bmpFromSmall.Dispose()
         Next
         SetIcon(1)
+        ' Mono's default minimum size hint has a negative height, which the window manager gives a window shown again.
+        Me.MinimumSize = New Size(300, 200)
         Me.Text = AppName
         Me.NotifyIcon1.Text = AppName
-        'CommandLineArgs -min
-        For Each CommandLineArg As String In My.Application.CommandLineArgs
-            If CommandLineArg.ToUpper = "-MIN" Then
-                Me.WindowState = FormWindowState.Minimized
-                Exit For
-            End If
-        Next
         Me.Timer1.Enabled = True
     End Sub
     Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
@@ -708,6 +703,15 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Timer1.Enabled = False
+        'CommandLineArgs -min: to the tray once the window is shown (Mono hangs minimising a window it is still showing)
+        For Each CommandLineArg As String In My.Application.CommandLineArgs
+            If CommandLineArg.ToUpper = "-MIN" Then
+                Me.Hide()
+                NotifyIcon1.Visible = True
+                NotifyIcon1.Icon = Icon.Clone()
+                Exit For
+            End If
+        Next
         Init()
     End Sub
     Private Sub ListView1_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ListView1.MouseClick
@@ -780,8 +784,16 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub frmSelneVikMain_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         If Me.WindowState = FormWindowState.Minimized Then
+            ' Mono takes no minimised window out of the taskbar (ShowInTaskbar makes a new window and loses it):
+            ' the window manager brings it back, and it is hidden instead.
+            Me.Activate()
+            Dim dtUntil As Date = Now.AddSeconds(3)
+            Do While Me.Visible AndAlso Form.ActiveForm IsNot Me AndAlso Now < dtUntil
+                Application.DoEvents()
+            Loop
+            Me.Hide()
             NotifyIcon1.Visible = True
-            Me.ShowInTaskbar = False
+            NotifyIcon1.Icon = Icon.Clone() ' Mono paints a tray icon shown again only when its icon changes
         Else
             NotifyIcon1.Visible = False
             Me.ShowInTaskbar = True
@@ -789,9 +801,13 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub NotifyIcon1_BalloonTipClicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NotifyIcon1.BalloonTipClicked
         Me.WindowState = FormWindowState.Normal
+        Me.Show()
+        NotifyIcon1.Visible = False
     End Sub
     Private Sub RestoreToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RestoreToolStripMenuItem.Click
         Me.WindowState = FormWindowState.Normal
+        Me.Show()
+        NotifyIcon1.Visible = False
     End Sub
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
@@ -801,6 +817,8 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub NotifyIcon1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.DoubleClick
         Me.WindowState = FormWindowState.Normal
+        Me.Show()
+        NotifyIcon1.Visible = False
     End Sub
     Private Sub PreferencesToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreferencesToolStripMenuItem1.Click
         'Send a command to the service for its current settings,
