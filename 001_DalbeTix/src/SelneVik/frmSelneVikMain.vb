@@ -784,8 +784,8 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub frmSelneVikMain_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         If Me.WindowState = FormWindowState.Minimized Then
-            ' Mono takes no minimised window out of the taskbar (ShowInTaskbar makes a new window and loses it):
-            ' the window manager brings it back, and it is hidden instead.
+            ' Mono takes no minimised window out of the taskbar (ShowInTaskbar makes a new window and loses it)
+            ' and hides only a window on screen: the window manager restores and activates it, then it is hidden.
             Me.Activate()
             Dim dtUntil As Date = Now.AddSeconds(3)
             Do While Me.Visible AndAlso Form.ActiveForm IsNot Me AndAlso Now < dtUntil
