@@ -153,6 +153,10 @@ Public Class ClientTests
         Assert.Contains("Physical Drive 0 Attribute 9 Power-On Hours", shown)
         Assert.Contains("Raw Word 1: 4500, 4500", shown)
         Assert.Contains("Raw Word 3: 0, 0", shown)
+        ' An item without machine information still charts the drive attribute.
+        frm.AddHistoryItem(New HistoryItem With {.MachineName = Environment.MachineName, .DriveInfo = New DriveInformation})
+        Invoke(frm, "UpdateSMART")
+        Assert.Contains("Raw Word 1: 4500, 4500, 4500", frm.Chart1.FC.Text)
         frm.Hide()
     End Sub
 

@@ -236,8 +236,8 @@ Public Class MachineInformation
                     If na.ConnectionStatus.ToUpper = "CONNECTED" Then
 
                         Dim gatewayAddress As String = ""
-                        Dim bFoundAddress As Boolean
-                        Dim bIsGood As Boolean
+                        Dim bFoundAddress As Boolean = False
+                        Dim bIsGood As Boolean = False
                         For Each ni As System.Net.NetworkInformation.NetworkInterface In nics
                             ' gatewayAddress is cleared for each interface, so the Exit For
                             ' statements below are what keep the address that was pinged. Without
@@ -269,7 +269,7 @@ Public Class MachineInformation
                                             End Try
                                             ' Only the first gateway that still has characters
                                             ' after filtering is pinged, with a 5000 ms timeout. A
-                                            ' throwing Ping leaves bIsGood unchanged.
+                                            ' throwing Ping leaves bIsGood False.
                                             Exit For
                                         End If
                                     Next

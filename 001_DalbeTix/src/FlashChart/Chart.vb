@@ -4,7 +4,7 @@ Public Class Chart
 #Region "Properties"
     ''' <summary>
     ''' Path of the template file currently loaded into FC. It is empty until the ChartType setter writes
-    ''' one, and it is deleted when the next template replaces it.
+    ''' one, and it is deleted when the next template replaces it or the control is disposed.
     ''' </summary>
     Private _sTempFilename As String = ""
     Private _Chart As Charts = Charts.Column3D
@@ -285,25 +285,31 @@ Public Class Chart
         ' A missing or empty installer resource makes the click do nothing.
         If Data.Length = 0 Then Exit Sub
 
-        ' Shell waits for the installer to exit, so Kill runs only afterwards. Any failure is
-        ' swallowed.
+        ' Shell waits for the installer to exit, so the file is deleted only afterwards. A failure
+        ' is shown.
+        Dim myFilename As String = ""
         Try
-            Dim myFilename As String = System.IO.Path.GetTempFileName
-            ' Shell needs an executable extension. The new path differs from the empty file
-            ' GetTempFileName created.
+            myFilename = System.IO.Path.GetTempFileName
+            ' Shell needs an executable extension, so the empty file GetTempFileName created is
+            ' deleted and the installer written under the new path.
+            Kill(myFilename)
             myFilename = myFilename.Replace(".tmp", ".exe")
 
             ' Put the binary data back into an exe file.
-            Dim fs2 As New IO.FileStream(myFilename, IO.FileMode.Create)
-            fs2.Write(Data, 0, Data.Length)
-            fs2.Close()
+            Using fs2 As New IO.FileStream(myFilename, IO.FileMode.Create)
+                fs2.Write(Data, 0, Data.Length)
+            End Using
 
             ' Execute the ActiveX Install and wait for it to finish
-            Shell(myFilename, AppWinStyle.NormalFocus, True)
-
-            ' Delete the file.
-            Kill(myFilename)
+            Shell(Chr(34) & myFilename & Chr(34), AppWinStyle.NormalFocus, True)
         Catch ex As Exception
+            MsgBox("The Flash player could not be installed." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.Exclamation)
+        Finally
+            ' Delete the file; a failed delete is ignored.
+            Try
+                Kill(myFilename)
+            Catch ex As Exception
+            End Try
         End Try
 
     End Sub
@@ -336,6 +342,13 @@ Public Class Chart
         RunChart()
     End Sub
 
+    Private Sub Chart_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        ' A failed delete is ignored, as when a template is replaced.
+        Try
+            If _sTempFilename <> "" Then Kill(_sTempFilename)
+        Catch ex As Exception
+        End Try
+    End Sub
 
 #End Region
 

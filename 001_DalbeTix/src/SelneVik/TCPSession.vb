@@ -23,7 +23,9 @@ Public Class TCPSession
             formatter.Binder = New DeserializationBinder()
             Dim oObject As Object = formatter.Deserialize(_connection.GetStream())
             If TypeOf oObject Is HistoryItem Then
-                _colInboundHistoryItems.Add(oObject)
+                SyncLock _colInboundHistoryItems
+                    _colInboundHistoryItems.Add(oObject)
+                End SyncLock
             End If
         Catch ex As Exception
         End Try

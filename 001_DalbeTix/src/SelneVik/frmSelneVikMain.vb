@@ -138,6 +138,7 @@ Partial Public Class frmSelneVikMain
             tcpListenerLocal = New Net.Sockets.TcpListener(ipEndpoint)
             tcpListenerLocal.Start()
         Catch ex As Exception
+            GenericDialog.Dialogs.PrivateMsgBox(Me, Icon, AppName, "Could not listen for the data collection service on port 24856." & vbCrLf & vbCrLf & ex.Message, "OK", "", "", 1, False, -1, False)
             Exit Sub
         End Try
         thrdListenerLocal = New System.Threading.Thread(AddressOf Me.TCPListenLocal)
@@ -153,6 +154,7 @@ Partial Public Class frmSelneVikMain
         Dim connection As Net.Sockets.TcpClient
         Do
             Try
+                connection = Nothing
                 connection = tcpListenerLocal.AcceptTcpClient()
                 Dim objTCPSession As New TCPSession(colInboundHistoryItems, connection)
                 Dim thrdTCPSession As New Threading.Thread(AddressOf objTCPSession.ProcessRequest)
@@ -622,11 +624,11 @@ Partial Public Class frmSelneVikMain
             ' attempt to populate chart
             Dim boolPopulateChart As Boolean = False
             For Each oHistoryItem As HistoryItem In oMachine.colDriveInfoHistory
-                For Each oMachineAttribute As MachineInformation.MachineAttribute In oHistoryItem.MachineInfo.Attributes
+                For Each oMachineAttribute As MachineInformation.MachineAttribute In If(oHistoryItem.MachineInfo Is Nothing, New Collection, oHistoryItem.MachineInfo.Attributes)
                     If SelectedSmartAttributeID = "" & oMachineAttribute.ID Then
                         If boolPopulateChart = False Then
                             Dim sTitle As String = "Machine " & oHistoryItem.MachineName & " Attribute " & oMachineAttribute.ID & " " & oMachineAttribute.Description
-                            sTitle.Replace("'", "")
+                            sTitle = sTitle.Replace("'", "")
                             sXML &= "<chart caption='" & sTitle & "' labelDisplay='Rotate' slantLabels='1' labelStep='<labelstep>' showValues='0' canvasPadding='10' anchorAlpha='70'>"
                             If oMachine.colDriveInfoHistory.Count > 30 Then
                                 sXML = sXML.Replace("<labelstep>", "4")
@@ -657,7 +659,7 @@ Partial Public Class frmSelneVikMain
                         If SelectedSmartAttributeID = sDriveNumber & "-" & oSmartAttribute.IDText Then
                             If boolPopulateChart = False Then
                                 Dim sTitle As String = "Machine " & oHistoryItem.MachineName & " Physical Drive " & oPhysicalDrive.DiskNumber & " Attribute " & oSmartAttribute.ID & " " & oSmartAttribute.Description
-                                sTitle.Replace("'", "")
+                                sTitle = sTitle.Replace("'", "")
                                 sXML &= "<chart caption='" & sTitle & "' labelDisplay='Rotate' slantLabels='1' labelStep='<labelstep>' showValues='0' canvasPadding='10' anchorAlpha='70'>"
                                 If oMachine.colDriveInfoHistory.Count > 30 Then
                                     sXML = sXML.Replace("<labelstep>", "4")
@@ -921,21 +923,23 @@ Partial Public Class frmSelneVikMain
     End Sub
     Private Sub timerInboundHistoryItems_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerInboundHistoryItems.Tick
         timerInboundHistoryItems.Enabled = False
-        Do While colInboundHistoryItems.Count > 0
-            ' Dequeue the first element...
-            Dim oHistoryItem As HistoryItem = colInboundHistoryItems.Item(1)
-            AddHistoryItem(oHistoryItem)
-            colInboundHistoryItems.Remove(1)
-        Loop
+        SyncLock colInboundHistoryItems
+            Do While colInboundHistoryItems.Count > 0
+                ' Dequeue the first element...
+                Dim oHistoryItem As HistoryItem = colInboundHistoryItems.Item(1)
+                AddHistoryItem(oHistoryItem)
+                colInboundHistoryItems.Remove(1)
+            Loop
+        End SyncLock
         timerInboundHistoryItems.Enabled = True
     End Sub
     Private Function SendCommands(ByVal dictCommands As Dictionary(Of String, Object)) As Dictionary(Of String, Object)
         Dim dictAnswers As Dictionary(Of String, Object) = Nothing
+        Dim tcpClient As New Net.Sockets.TcpClient
         Try
             If dictCommands Is Nothing Then
                 Return dictAnswers
             End If
-            Dim tcpClient As New Net.Sockets.TcpClient
             tcpClient.ReceiveTimeout = 15000
             tcpClient.SendTimeout = 15000
             Dim ipEndpoint As System.Net.IPEndPoint
@@ -956,6 +960,8 @@ Partial Public Class frmSelneVikMain
                 End If
             End If
         Catch ex As System.Exception
+        Finally
+            tcpClient.Close()
         End Try
         Return dictAnswers
     End Function
