@@ -166,6 +166,7 @@ Public Class ServiceTests
             Dim sAlarms As String = Utility.SerializeCustomAlarmSettings(alarms)
             Command("CUSTOMMACHINEALARMS", sAlarms)
             Assert.Equal(sAlarms, Command("GETCUSTOMMACHINEALARMS")("CUSTOMMACHINEALARMS"))
+            Assert.Equal(sAlarms, My.Settings.CustomMachineAlarms)
             Command("CHECKNOW")
             Assert.True(WaitFor(Function() Items(received).Length = 5))
             Assert.Equal("Advisory", Attribute(Items(received)(4), "CPU").Status)
@@ -209,6 +210,15 @@ Public Class ServiceTests
         Dim history As Collection = CType(svc.colMachines("M"), Machine).colDriveInfoHistory
         Assert.Equal(2, history.Count)
         Assert.Equal(first.AddMinutes(2), CType(history(2), HistoryItem).Timestamp)
+
+        ' An item that fails to be processed (its predecessor has no drive information) is
+        ' dropped, and the items queued behind it are processed.
+        My.Settings.LicensedNumberOfClients = 2
+        StartLoop(svc, "HistoryProcess")
+        svc.colInboundHistoryItems.Add(New HistoryItem With {.MachineName = "M", .Timestamp = first.AddMinutes(5)})
+        svc.colInboundHistoryItems.Add(New HistoryItem With {.MachineName = "M", .DriveInfo = New DriveInformation, .Timestamp = first.AddMinutes(6)})
+        svc.CheckHardware()
+        Assert.True(WaitFor(Function() svc.colMachines.Contains(Environment.MachineName), 10))
     End Sub
 
     <Fact>

@@ -36,7 +36,9 @@ Public Class TCPSession
                     oHistoryItemRouteItem.MachineName = System.Environment.MachineName
                     oHistoryItemRouteItem.AppVersion = _caller.AppVersion
                     oHistoryItem.colReceivers.Add(oHistoryItemRouteItem, System.Environment.MachineName.ToUpper)
-                    _caller.colInboundHistoryItems.Add(oHistoryItem)
+                    SyncLock _caller.colInboundHistoryItems
+                        _caller.colInboundHistoryItems.Add(oHistoryItem)
+                    End SyncLock
                 End If
 
             ElseIf sTypeName.StartsWith("DICTIONARY") Then
@@ -50,6 +52,8 @@ Public Class TCPSession
             _Stream.Close()
             _clientSocket.Close()
         Catch ex As Exception
+            _oTCPClient.Close()
+            _caller.evlMain.WriteEntry("TCPSession exception " & ex.ToString)
         End Try
 
         Try
@@ -73,8 +77,8 @@ Public Class TCPSession
                         Case "CHECKEVERYMINUTES"
                             If bFromTrustedEndpoint Then
                                 My.Settings.CheckEveryMinutes = CType(kvp.Value, Long)
-                                My.Settings.Save()
                                 If My.Settings.CheckEveryMinutes < 1 Then My.Settings.CheckEveryMinutes = 1
+                                My.Settings.Save()
                                 _caller.Timer1.Interval = 60000 * My.Settings.CheckEveryMinutes
                             End If
 
@@ -172,8 +176,6 @@ Public Class TCPSession
                         Case "GETCUSTOMMACHINEALARMS"
                             If bFromTrustedEndpoint Then
                                 dictResponse.Add("CUSTOMMACHINEALARMS", My.Settings.CustomMachineAlarms)
-                                My.Settings.CustomMachineAlarms = CType(kvp.Value, String)
-                                My.Settings.Save()
                             End If
 
                         Case "LICENSEDNUMBEROFCLIENTS"

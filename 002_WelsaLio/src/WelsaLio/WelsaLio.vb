@@ -205,6 +205,7 @@ Public Class WelsaLio
         Dim client As TcpClient
         Do
             Try
+                client = Nothing
                 client = tcpListenerLocal.AcceptTcpClient()
                 Dim session As New TCPSession(Me, client)
                 Dim t As New Thread(AddressOf session.ProcessRequest)
@@ -291,11 +292,13 @@ Public Class WelsaLio
                     oMachine.AlarmStateChanged = True
                 End If
                 If oMachine.HasNoContactAlarm Or oMachine.AlarmStateChanged Or oMachine.HasSMARTAdvisory Or oMachine.HasSMARTPreFailure Then
-                    If colAlarmMachines.Contains(oMachine.MachineName & "-" & oMachine.AlarmFingerprint) = False Then
-                        If oMachine.IgnoreAlarms = False Then
-                            colAlarmMachines.Add(oMachine, oMachine.MachineName & "-" & oMachine.AlarmFingerprint)
+                    SyncLock colAlarmMachines
+                        If colAlarmMachines.Contains(oMachine.MachineName & "-" & oMachine.AlarmFingerprint) = False Then
+                            If oMachine.IgnoreAlarms = False Then
+                                colAlarmMachines.Add(oMachine, oMachine.MachineName & "-" & oMachine.AlarmFingerprint)
+                            End If
                         End If
-                    End If
+                    End SyncLock
                 End If
             Next
         Catch ex As Exception
@@ -315,7 +318,10 @@ Public Class WelsaLio
                 Do Until colInboundHistoryItems.Count = 0
                     Dim colMachineNamesSentFromThisService As New Collection
                     Dim oHistoryItem As HistoryItem
-                    oHistoryItem = colInboundHistoryItems.Item(1)
+                    SyncLock colInboundHistoryItems
+                        oHistoryItem = colInboundHistoryItems.Item(1)
+                        colInboundHistoryItems.Remove(1)
+                    End SyncLock
                     AddHistoryItem(oHistoryItem)
                     SendHistoryItemToLocalApp(oHistoryItem)
                     colMachineNamesSentFromThisService.Add(Environment.MachineName, Environment.MachineName.ToUpper)
@@ -328,7 +334,9 @@ Public Class WelsaLio
                                     Dim oForwardItem As New ForwardItem
                                     oForwardItem.MachineName = sMachineName
                                     oForwardItem.aHistoryItem = oHistoryItem
-                                    colForwardHistoryItems.Add(oForwardItem)
+                                    SyncLock colForwardHistoryItems
+                                        colForwardHistoryItems.Add(oForwardItem)
+                                    End SyncLock
                                 End If
                             End If
                         Next
@@ -348,12 +356,13 @@ Public Class WelsaLio
                                     Dim oForwardItem As New ForwardItem
                                     oForwardItem.MachineName = sMachineName
                                     oForwardItem.aHistoryItem = oHistoryItem
-                                    colForwardHistoryItems.Add(oForwardItem)
+                                    SyncLock colForwardHistoryItems
+                                        colForwardHistoryItems.Add(oForwardItem)
+                                    End SyncLock
                                 End If
                             End If
                         Next
                     End If
-                    colInboundHistoryItems.Remove(1)
                 Loop
             Catch ex As Exception
             End Try
@@ -372,12 +381,16 @@ Public Class WelsaLio
             Try
                 Do Until colAlarmMachines.Count = 0
                     Dim oMachine As Machine
-                    oMachine = colAlarmMachines.Item(1)
+                    SyncLock colAlarmMachines
+                        oMachine = colAlarmMachines.Item(1)
+                    End SyncLock
                     If oMachine.AlarmStateChanged Then
                         If My.Settings.OnAlarmSendEmail Then SendAlarmEmail(oMachine)
                         oMachine.AlarmStateChanged = False
                     End If
-                    colAlarmMachines.Remove(1)
+                    SyncLock colAlarmMachines
+                        colAlarmMachines.Remove(1)
+                    End SyncLock
                 Loop
             Catch ex As Exception
             End Try
@@ -435,6 +448,7 @@ Public Class WelsaLio
                             sEmailSubject = AppName & " ALARM MESSAGE ALARMS CLEARED"
                         End If
                         Dim bResult As Boolean = Utility.SendMail(My.Settings.EmailServer, sEmailRecipient, sEmailRecipient, sEmailSubject, sBody, Nothing, sError)
+                        If bResult = False Then evlMain.WriteEntry("SendAlarmEmail to " & sEmailRecipient & " failed: " & sError)
                     Catch ex As Exception
                     End Try
                 Catch ex As Exception
@@ -447,13 +461,18 @@ Public Class WelsaLio
         Do
             Try
                 Do Until colForwardHistoryItems.Count = 0
-                    Dim obj As Object = colForwardHistoryItems.Item(1)
+                    Dim obj As Object
+                    SyncLock colForwardHistoryItems
+                        obj = colForwardHistoryItems.Item(1)
+                    End SyncLock
                     Dim oForwardItem As ForwardItem = obj
                     Dim oHistoryItem As HistoryItem = oForwardItem.aHistoryItem
                     If oHistoryItem.colReceivers.Contains(oForwardItem.MachineName.ToUpper) = False Then
                         SendHistoryItemToService(oForwardItem.MachineName, oHistoryItem)
                     End If
-                    colForwardHistoryItems.Remove(1)
+                    SyncLock colForwardHistoryItems
+                        colForwardHistoryItems.Remove(1)
+                    End SyncLock
                 Loop
             Catch ex As Exception
             End Try
@@ -584,10 +603,10 @@ Public Class WelsaLio
     Friend Function SendCommandsToApp(ByVal sMachineName As String, ByVal dictCommands As Dictionary(Of String, Object)) As Dictionary(Of String, Object)
         'go to a client process and execute commands
         Dim dictResult As New Dictionary(Of String, Object)
+        Dim tcp As New TcpClient
         Try
             If dictCommands Is Nothing Then Return dictResult
             If IsMachineInEnterpriseAddresses(sMachineName) = False Then Return dictResult
-            Dim tcp As New TcpClient
             tcp.ReceiveTimeout = 30000
             tcp.SendTimeout = 30000
             Dim peRemote As New IPEndPoint(Utility.GetIPAddressByMachineName(sMachineName, Utility.IPAddressPreference.IPv4ElseIPv6), 24856)
@@ -606,6 +625,8 @@ Public Class WelsaLio
                 End If
             End If
         Catch ex As Exception
+        Finally
+            tcp.Close()
         End Try
         Return dictResult
     End Function
@@ -648,10 +669,10 @@ Public Class WelsaLio
     Friend Function SendCommandsToService(ByVal sMachineName As String, ByVal dictCommands As Dictionary(Of String, Object)) As Dictionary(Of String, Object)
         'go to a service and execute commands
         Dim dictResult As New Dictionary(Of String, Object)
+        Dim tcp As New TcpClient
         Try
             If dictCommands Is Nothing Then Return dictResult
             If IsMachineInEnterpriseAddresses(sMachineName) = False Then Return dictResult
-            Dim tcp As New TcpClient
             tcp.ReceiveTimeout = 30000
             tcp.SendTimeout = 30000
             Dim peRemote As New IPEndPoint(Utility.GetIPAddressByMachineName(sMachineName, Utility.IPAddressPreference.IPv4ElseIPv6), 24857)
@@ -670,6 +691,8 @@ Public Class WelsaLio
                 End If
             End If
         Catch ex As Exception
+        Finally
+            tcp.Close()
         End Try
         Return dictResult
     End Function
@@ -940,16 +963,18 @@ Public Class WelsaLio
             oRouteItem.AppVersion = AppVersion
             aHistoryItem.colReceivers.Add(oRouteItem, Environment.MachineName.ToUpper)
 
-            colInboundHistoryItems.Add(aHistoryItem)
+            SyncLock colInboundHistoryItems
+                colInboundHistoryItems.Add(aHistoryItem)
+            End SyncLock
         Catch ex As Exception
         End Try
 
     End Sub
 
     Private Sub SendHistoryItemToLocalApp(ByVal aHistoryItem As HistoryItem)
+        Dim tcp As New TcpClient
         Try
             If aHistoryItem Is Nothing Then Exit Sub
-            Dim tcp As New TcpClient
             tcp.ReceiveTimeout = 30000
             tcp.SendTimeout = 30000
             Dim peRemote As New IPEndPoint(Utility.GetIPAddressByMachineName(Environment.MachineName, Utility.IPAddressPreference.IPv4ElseIPv6), 24856)
@@ -965,13 +990,15 @@ Public Class WelsaLio
                 End If
             End If
         Catch ex As Exception
+        Finally
+            tcp.Close()
         End Try
     End Sub
 
     Private Sub SendHistoryItemToService(ByVal sMachineName As String, ByVal aHistoryItem As HistoryItem)
+        Dim tcp As New TcpClient
         Try
             If aHistoryItem Is Nothing Then Exit Sub
-            Dim tcp As New TcpClient
             tcp.ReceiveTimeout = 30000
             tcp.SendTimeout = 30000
             Dim peRemote As New IPEndPoint(Utility.GetIPAddressByMachineName(sMachineName, Utility.IPAddressPreference.IPv4ElseIPv6), 24857)
@@ -987,6 +1014,8 @@ Public Class WelsaLio
                 End If
             End If
         Catch ex As Exception
+        Finally
+            tcp.Close()
         End Try
     End Sub
 
