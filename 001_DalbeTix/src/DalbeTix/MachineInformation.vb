@@ -886,17 +886,17 @@ Public Class MachineAttribute
         Public Function ToString(ByRef tabLevel As Long) As String
             Dim sRet As String = ""
 
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "Processor {")
+            sRet = sRet & AddToStringLine(tabLevel, "Processor {")
             tabLevel += 1
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "ProcessorID", Me.ProcessorID)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "PercentUtilized", Me.PercentUtilized)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "NumberOfCores", Me.NumberOfCores)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "NumberOfLogicalProcessors", Me.NumberOfLogicalProcessors)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "Architecture", Me.Architecture)
+            sRet = sRet & AddToStringKVLine(tabLevel, "ProcessorID", Me.ProcessorID)
+            sRet = sRet & AddToStringKVLine(tabLevel, "PercentUtilized", Me.PercentUtilized)
+            sRet = sRet & AddToStringKVLine(tabLevel, "NumberOfCores", Me.NumberOfCores)
+            sRet = sRet & AddToStringKVLine(tabLevel, "NumberOfLogicalProcessors", Me.NumberOfLogicalProcessors)
+            sRet = sRet & AddToStringKVLine(tabLevel, "Architecture", Me.Architecture)
 
             tabLevel -= 1
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "}") & vbCrLf
+            sRet = sRet & AddToStringLine(tabLevel, "}") & vbCrLf
 
             Return sRet
         End Function
@@ -925,16 +925,16 @@ Public Class MachineAttribute
         Public Function ToString(ByRef tabLevel As Long) As String
             Dim sRet As String = ""
 
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "ThermalZone {")
+            sRet = sRet & AddToStringLine(tabLevel, "ThermalZone {")
             tabLevel += 1
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "InstanceName", Me.InstanceName)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "CurrentTemperature", Me.CurrentTemperature)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "PassiveTripPoint", Me.PassiveTripPoint)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "CriticalTripPoint", Me.CriticalTripPoint)
+            sRet = sRet & AddToStringKVLine(tabLevel, "InstanceName", Me.InstanceName)
+            sRet = sRet & AddToStringKVLine(tabLevel, "CurrentTemperature", Me.CurrentTemperature)
+            sRet = sRet & AddToStringKVLine(tabLevel, "PassiveTripPoint", Me.PassiveTripPoint)
+            sRet = sRet & AddToStringKVLine(tabLevel, "CriticalTripPoint", Me.CriticalTripPoint)
 
             tabLevel -= 1
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "}") & vbCrLf
+            sRet = sRet & AddToStringLine(tabLevel, "}") & vbCrLf
 
             Return sRet
         End Function
@@ -960,15 +960,15 @@ Public Class MachineAttribute
         Public Function ToString(ByRef tabLevel As Long) As String
             Dim sRet As String = ""
 
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "Memory {")
+            sRet = sRet & AddToStringLine(tabLevel, "Memory {")
             tabLevel += 1
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "TotalPhysicalMemoryMB", Me.TotalPhysicalMemory)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "FreePhysicalMemoryMB", Me.FreePhysicalMemory)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "PercentUtilized", Me.PercentUtilized)
+            sRet = sRet & AddToStringKVLine(tabLevel, "TotalPhysicalMemoryMB", Me.TotalPhysicalMemory)
+            sRet = sRet & AddToStringKVLine(tabLevel, "FreePhysicalMemoryMB", Me.FreePhysicalMemory)
+            sRet = sRet & AddToStringKVLine(tabLevel, "PercentUtilized", Me.PercentUtilized)
 
             tabLevel -= 1
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "}") & vbCrLf
+            sRet = sRet & AddToStringLine(tabLevel, "}") & vbCrLf
 
             Return sRet
         End Function
@@ -991,14 +991,14 @@ Public Class MachineAttribute
         Public Function ToString(ByRef tabLevel As Long) As String
             Dim sRet As String = ""
 
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "Fan {")
+            sRet = sRet & AddToStringLine(tabLevel, "Fan {")
             tabLevel += 1
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "Name", Me.Name)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "Status", Me.Status)
+            sRet = sRet & AddToStringKVLine(tabLevel, "Name", Me.Name)
+            sRet = sRet & AddToStringKVLine(tabLevel, "Status", Me.Status)
 
             tabLevel -= 1
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "}") & vbCrLf
+            sRet = sRet & AddToStringLine(tabLevel, "}") & vbCrLf
 
             Return sRet
         End Function
@@ -1034,22 +1034,22 @@ Public Class MachineAttribute
         Public Function ToString(ByRef tabLevel As Long) As String
             Dim sRet As String = ""
 
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "NetworkAdapter {")
+            sRet = sRet & AddToStringLine(tabLevel, "NetworkAdapter {")
             tabLevel += 1
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "InstanceName", Me.InstanceName)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "Name", Me.Name)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "ConnectionStatus", Me.ConnectionStatus)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "Speed", Me.Speed)
+            sRet = sRet & AddToStringKVLine(tabLevel, "InstanceName", Me.InstanceName)
+            sRet = sRet & AddToStringKVLine(tabLevel, "Name", Me.Name)
+            sRet = sRet & AddToStringKVLine(tabLevel, "ConnectionStatus", Me.ConnectionStatus)
+            sRet = sRet & AddToStringKVLine(tabLevel, "Speed", Me.Speed)
 
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "CurrentBandwidth", Me.CurrentBandwidth)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "BytesReceivedPerSec", Me.BytesReceivedPerSec)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "BytesSentPerSec", Me.BytesSentPerSec)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "PacketsReceivedDiscarded", Me.PacketsReceivedDiscarded)
-            sRet = sRet & AddToStringKVLine(CLng(tabLevel), "PacketsReceivedErrors", Me.PacketsReceivedErrors)
+            sRet = sRet & AddToStringKVLine(tabLevel, "CurrentBandwidth", Me.CurrentBandwidth)
+            sRet = sRet & AddToStringKVLine(tabLevel, "BytesReceivedPerSec", Me.BytesReceivedPerSec)
+            sRet = sRet & AddToStringKVLine(tabLevel, "BytesSentPerSec", Me.BytesSentPerSec)
+            sRet = sRet & AddToStringKVLine(tabLevel, "PacketsReceivedDiscarded", Me.PacketsReceivedDiscarded)
+            sRet = sRet & AddToStringKVLine(tabLevel, "PacketsReceivedErrors", Me.PacketsReceivedErrors)
 
             tabLevel -= 1
-            sRet = sRet & AddToStringLine(CLng(tabLevel), "}") & vbCrLf
+            sRet = sRet & AddToStringLine(tabLevel, "}") & vbCrLf
 
             Return sRet
         End Function

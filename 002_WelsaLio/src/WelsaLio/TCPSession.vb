@@ -44,7 +44,7 @@ Public Class TCPSession
             ElseIf sTypeName.StartsWith("DICTIONARY") Then
                 Dim dictCommand As Dictionary(Of String, Object) = CType(oObject, Dictionary(Of String, Object))
                 Dim dictResponse As Dictionary(Of String, Object) = Nothing
-                dictResponse = ProcessCommand(dictCommand, _caller.IsRemoteAddressTrusted(IPAddress.Parse(CType(_oTCPClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString).ToString))
+                dictResponse = ProcessCommand(dictCommand, _caller.IsRemoteAddressTrusted(CType(_oTCPClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString))
                 Dim oBinaryFormatter2 As New BinaryFormatter
                 oBinaryFormatter2.Serialize(_Stream, dictResponse)
                 _Stream.Flush()
