@@ -38,9 +38,7 @@ Public Class DNSQuery
         Dim request As Request = New Request
         request.AddQuestion(New Question(domainName, type, DnsClass.IN))
 
-        Dim response As Response = Resolver.Lookup(request, dnsServer)
-
-        Return response
+        Return Resolver.Lookup(request, dnsServer)
     End Function
 
 End Class

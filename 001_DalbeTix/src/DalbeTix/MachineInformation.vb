@@ -655,8 +655,7 @@ Public Class MachineInformation
 
             For Each obj As ManagementObject In collection
                 Try
-                    Dim namePerf As String = ""
-                    namePerf = CStr(obj("Name"))
+                    Dim namePerf As String = CStr(obj("Name"))
                     If Not namePerf Is Nothing Then
                         ' Performance counter instance names can differ in punctuation from the
                         ' Win32_NetworkAdapter name, e.g. "Adapter [2]" against "Adapter (2)".

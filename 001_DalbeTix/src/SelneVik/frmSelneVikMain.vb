@@ -33,7 +33,6 @@ Partial Public Class frmSelneVikMain
             Dim oHost As Net.IPHostEntry
 
             Try
-                oHost = Nothing
                 oHost = System.Net.Dns.GetHostEntry(Environment.MachineName)
                 For Each oIPAddress As System.Net.IPAddress In oHost.AddressList
                     Dim sIPAddressHostTrim As String = oIPAddress.ToString()
@@ -46,7 +45,6 @@ Partial Public Class frmSelneVikMain
             Try
                 Dim oArrayList As ArrayList = EnterpriseAddressesToArrayList()
                 For Each sHostEntryName As String In oArrayList
-                    oHost = Nothing
                     oHost = System.Net.Dns.GetHostEntry(sHostEntryName)
                     For Each oIPAddress As System.Net.IPAddress In oHost.AddressList
                         Dim sIPAddressEnterpriseTrim As String = oIPAddress.ToString()
@@ -127,7 +125,6 @@ Partial Public Class frmSelneVikMain
         Dim ipEndpoint As System.Net.IPEndPoint
         Dim ipAddress As System.Net.IPAddress
         Try
-            ipEndpoint = Nothing
             ipAddress = Utility.GetIPAddressByMachineName(Environment.MachineName, Utility.IPAddressPreference.IPv4ElseIPv6Any)
             If ipAddress Is Nothing Then
                 GenericDialog.Dialogs.PrivateMsgBox(Me, Icon, AppName, "This machine does not seem to have either IPv4 or IPv6 installed." & vbCrLf & vbCrLf & AppName & " will now exit.", "OK", "", "", 1, False, -1, False)
@@ -760,7 +757,7 @@ Partial Public Class frmSelneVikMain
                     My.Settings.Save()
                     dictCommands = New Dictionary(Of String, Object)
                     dictCommands.Add("CUSTOMMACHINEALARMS", My.Settings.CustomMachineAlarms)
-                    Dim dictAnswer As Dictionary(Of String, Object) = SendCommands(dictCommands)
+                    SendCommands(dictCommands)
                     Exit For
                 End If
             Next

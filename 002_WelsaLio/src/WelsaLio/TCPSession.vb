@@ -22,10 +22,9 @@ Public Class TCPSession
     Public Sub ProcessRequest()
         Try
             Dim oBinaryFormatter As New BinaryFormatter
-            Dim oObject As Object = Nothing
             oBinaryFormatter.Binder = New DalbeTix.DeserializationBinder()
 
-            oObject = oBinaryFormatter.Deserialize(_Stream)
+            Dim oObject As Object = oBinaryFormatter.Deserialize(_Stream)
 
             Dim sTypeName = oObject.GetType.Name.ToUpper
             If sTypeName.StartsWith("HISTORYITEM") Then
@@ -43,8 +42,7 @@ Public Class TCPSession
 
             ElseIf sTypeName.StartsWith("DICTIONARY") Then
                 Dim dictCommand As Dictionary(Of String, Object) = CType(oObject, Dictionary(Of String, Object))
-                Dim dictResponse As Dictionary(Of String, Object) = Nothing
-                dictResponse = ProcessCommand(dictCommand, _caller.IsRemoteAddressTrusted(CType(_oTCPClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString))
+                Dim dictResponse As Dictionary(Of String, Object) = ProcessCommand(dictCommand, _caller.IsRemoteAddressTrusted(CType(_oTCPClient.Client.RemoteEndPoint, IPEndPoint).Address.ToString))
                 Dim oBinaryFormatter2 As New BinaryFormatter
                 oBinaryFormatter2.Serialize(_Stream, dictResponse)
                 _Stream.Flush()

@@ -246,14 +246,10 @@ Public Class WelsaLio
         If oMachine.colDriveInfoHistory.Count > 0 Then
             Dim prevHistoryItem As HistoryItem
             prevHistoryItem = oMachine.colDriveInfoHistory.Item(oMachine.colDriveInfoHistory.Count)
-            For Each DiskObject As Object In prevHistoryItem.DriveInfo.PhysicalDiskItems
-                Dim PhysicalDiskItem As DriveInformation.PhysicalDisk
-                PhysicalDiskItem = DiskObject
+            For Each PhysicalDiskItem As DriveInformation.PhysicalDisk In prevHistoryItem.DriveInfo.PhysicalDiskItems
                 PhysicalDiskItem.SMARTData = Nothing
                 PhysicalDiskItem.SMARTThreasholds = Nothing
-                For Each SMartObject As Object In PhysicalDiskItem.SMART
-                    Dim SMARTItem As DriveInformation.SMARTAttribute
-                    SMARTItem = SMartObject
+                For Each SMARTItem As DriveInformation.SMARTAttribute In PhysicalDiskItem.SMART
                     SMARTItem.DescriptionLong = Nothing
                 Next
             Next
@@ -273,7 +269,6 @@ Public Class WelsaLio
     Private Sub CalcAlarmsForAllMachines()
         Try
             For Each oMachine As Machine In colMachines
-                Dim dtNow As Date = Now
                 oMachine.LastHistoryAddedMinutesAgo = CLng(Math.Floor((Now - oMachine.TimestampLastHistoryAdded).TotalMinutes))
                 If My.Settings.AlarmOnNoContact = True Then
                     If oMachine.LastHistoryAddedMinutesAgo >= My.Settings.NoContactAlarmMinutes Then
@@ -461,11 +456,10 @@ Public Class WelsaLio
         Do
             Try
                 Do Until colForwardHistoryItems.Count = 0
-                    Dim obj As Object
+                    Dim oForwardItem As ForwardItem
                     SyncLock colForwardHistoryItems
-                        obj = colForwardHistoryItems.Item(1)
+                        oForwardItem = colForwardHistoryItems.Item(1)
                     End SyncLock
-                    Dim oForwardItem As ForwardItem = obj
                     Dim oHistoryItem As HistoryItem = oForwardItem.aHistoryItem
                     If oHistoryItem.colReceivers.Contains(oForwardItem.MachineName.ToUpper) = False Then
                         SendHistoryItemToService(oForwardItem.MachineName, oHistoryItem)
@@ -488,8 +482,7 @@ Public Class WelsaLio
             Dim arEntAddr As New ArrayList
             Dim bFound As Boolean = False
             Dim LowestPingMinutes As Long = 9999999L
-            Dim ar As ArrayList = New ArrayList
-            ar = Utility.EnterpriseAddressesToArrayList(My.Settings.EnterpriseAddress)
+            Dim ar As ArrayList = Utility.EnterpriseAddressesToArrayList(My.Settings.EnterpriseAddress)
             For Each sIPAddress As String In ar
                 Dim dictCommands As New Dictionary(Of String, Object)
                 dictCommands.Add("GETSERVICECONFIG", Environment.MachineName)
@@ -549,7 +542,6 @@ Public Class WelsaLio
             Dim hostEntry As System.Net.IPHostEntry
             Try
                 'is this machine's local address?
-                hostEntry = Nothing
                 hostEntry = System.Net.Dns.GetHostEntry(Environment.MachineName)
                 For Each ip As System.Net.IPAddress In hostEntry.AddressList
                     Dim sCheckAddr As String = ip.ToString
@@ -563,7 +555,6 @@ Public Class WelsaLio
                 'is the address in the enterprise administration list?
                 Dim arEnterprise As ArrayList = Utility.EnterpriseAddressesToArrayList(My.Settings.EnterpriseAddress)
                 For Each sEntName As String In arEnterprise
-                    hostEntry = Nothing
                     hostEntry = System.Net.Dns.GetHostEntry(sEntName)
                     For Each ip As System.Net.IPAddress In hostEntry.AddressList
                         Dim sCheck As String = ip.ToString
@@ -580,7 +571,6 @@ Public Class WelsaLio
     End Function
 
     Friend Function IsMachineInEnterpriseAddresses(ByVal sMachinename As String) As Boolean
-        Dim bResult As Boolean = False
         Try
             If sMachinename Is Nothing Then Return False
             If sMachinename.Trim = "" Then Return False
@@ -590,7 +580,7 @@ Public Class WelsaLio
             Next
         Catch ex As Exception
         End Try
-        Return bResult
+        Return False
     End Function
 
     Friend Sub Reboot()
