@@ -16,6 +16,6 @@ Public Class Machine
     Public LastHistoryAddedMinutesAgo As Long
     Public IgnoreAlarms As Boolean
     Public Hidden As Boolean
-    Public LastestItemNeedsPainting As Boolean
+    Public LatestItemNeedsPainting As Boolean
 End Class
 End Namespace

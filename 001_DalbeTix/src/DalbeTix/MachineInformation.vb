@@ -591,16 +591,16 @@ Public Class MachineInformation
                     '11	Invalid address.
                     '12	Credentials required.
 
-                    Dim bRet As Object = -1
-                    ' bRet stays -1 when the status is missing or unparsable, matching no Case, so
-                    ' ConnectionStatus keeps "unknown". Only status 2 leads to PING and NET
-                    ' attributes, since both loops test for "CONNECTED".
+                    Dim netConnStatus As Object = -1
+                    ' netConnStatus stays -1 when the status is missing or unparsable, matching no
+                    ' Case, so ConnectionStatus keeps "unknown". Only status 2 leads to PING and
+                    ' NET attributes, since both loops test for "CONNECTED".
                     Try
-                        bRet = UShort.Parse(CStr(obj("NetConnectionStatus")))
+                        netConnStatus = UShort.Parse(CStr(obj("NetConnectionStatus")))
                     Catch ex As Exception
                     End Try
 
-                    Select Case bRet
+                    Select Case netConnStatus
                         Case 0
                             na.ConnectionStatus = "Disconnected"
                         Case 1

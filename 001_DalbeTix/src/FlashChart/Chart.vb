@@ -140,9 +140,9 @@ Public Class Chart
                 _sTempFilename = System.IO.Path.GetTempFileName
 
                 ' Put the binary data back into an SWF file.
-                Dim fs2 As New IO.FileStream(_sTempFilename, IO.FileMode.Create)
-                fs2.Write(Data, 0, Data.Length)
-                fs2.Close()
+                Dim fs As New IO.FileStream(_sTempFilename, IO.FileMode.Create)
+                fs.Write(Data, 0, Data.Length)
+                fs.Close()
 
                 ' Playback this media now.
                 FC.Movie = _sTempFilename
@@ -296,8 +296,8 @@ Public Class Chart
             myFilename = myFilename.Replace(".tmp", ".exe")
 
             ' Put the binary data back into an exe file.
-            Using fs2 As New IO.FileStream(myFilename, IO.FileMode.Create)
-                fs2.Write(Data, 0, Data.Length)
+            Using fs As New IO.FileStream(myFilename, IO.FileMode.Create)
+                fs.Write(Data, 0, Data.Length)
             End Using
 
             ' Execute the ActiveX Install and wait for it to finish

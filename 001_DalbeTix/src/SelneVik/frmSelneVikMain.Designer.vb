@@ -42,7 +42,7 @@ Partial Class frmSelneVikMain
         Me.colID = New System.Windows.Forms.ColumnHeader
         Me.colDescription = New System.Windows.Forms.ColumnHeader
         Me.colStatus = New System.Windows.Forms.ColumnHeader
-        Me.volValue = New System.Windows.Forms.ColumnHeader
+        Me.colValue = New System.Windows.Forms.ColumnHeader
         Me.colWorst = New System.Windows.Forms.ColumnHeader
         Me.colThreshold = New System.Windows.Forms.ColumnHeader
         Me.colRaw1 = New System.Windows.Forms.ColumnHeader
@@ -169,7 +169,7 @@ Partial Class frmSelneVikMain
         '
         'ListView1
         '
-        Me.ListView1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colID, Me.colDescription, Me.colStatus, Me.volValue, Me.colWorst, Me.colThreshold, Me.colRaw1, Me.colRaw2, Me.colRaw3, Me.colRaw64})
+        Me.ListView1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.colID, Me.colDescription, Me.colStatus, Me.colValue, Me.colWorst, Me.colThreshold, Me.colRaw1, Me.colRaw2, Me.colRaw3, Me.colRaw64})
         Me.ListView1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.ListView1.FullRowSelect = True
         Me.ListView1.HeaderStyle = System.Windows.Forms.ColumnHeaderStyle.Nonclickable
@@ -200,10 +200,10 @@ Partial Class frmSelneVikMain
         Me.colStatus.Text = "Status"
         Me.colStatus.Width = 70
         '
-        'volValue
+        'colValue
         '
-        Me.volValue.Text = "Value"
-        Me.volValue.Width = 40
+        Me.colValue.Text = "Value"
+        Me.colValue.Width = 40
         '
         'colWorst
         '
@@ -388,7 +388,7 @@ Partial Class frmSelneVikMain
     Friend WithEvents colID As System.Windows.Forms.ColumnHeader
     Friend WithEvents colDescription As System.Windows.Forms.ColumnHeader
     Friend WithEvents colStatus As System.Windows.Forms.ColumnHeader
-    Friend WithEvents volValue As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colValue As System.Windows.Forms.ColumnHeader
     Friend WithEvents colWorst As System.Windows.Forms.ColumnHeader
     Friend WithEvents colThreshold As System.Windows.Forms.ColumnHeader
     Friend WithEvents colRaw1 As System.Windows.Forms.ColumnHeader

@@ -396,10 +396,10 @@ Partial Public Class frmSelneVikMain
             Dim oHistoryItem As HistoryItem = oMachine.colDriveInfoHistory(oMachine.colDriveInfoHistory.Count)
             ListView1.Groups.Clear()
             ListView1.Items.Clear()
-            Dim colMachineInfo As DalbeTix.MachineInformation = oHistoryItem.MachineInfo
-            If colMachineInfo IsNot Nothing Then
+            Dim oMachineInfo As DalbeTix.MachineInformation = oHistoryItem.MachineInfo
+            If oMachineInfo IsNot Nothing Then
                 ListView1.Groups.Add("Machine" & oMachine.MachineName, "Machine " & oHistoryItem.MachineName & " (" & oHistoryItem.MachineInfo.OS.OSVersionBestInterpreted & ")")
-                For Each MachineAttribute As DalbeTix.MachineInformation.MachineAttribute In colMachineInfo.Attributes
+                For Each MachineAttribute As DalbeTix.MachineInformation.MachineAttribute In oMachineInfo.Attributes
                     Dim oListViewItem = New ListViewItem
                     oListViewItem.Text = "" & MachineAttribute.ID
                     oListViewItem.Name = MachineAttribute.UniqueID

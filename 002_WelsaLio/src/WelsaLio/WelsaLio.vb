@@ -481,7 +481,7 @@ Public Class WelsaLio
         Try
             Dim arEntAddr As New ArrayList
             Dim bFound As Boolean = False
-            Dim LowestPingMinutes As Long = 9999999L
+            Dim LowestCheckEveryMinutes As Long = 9999999L
             Dim ar As ArrayList = Utility.EnterpriseAddressesToArrayList(My.Settings.EnterpriseAddress)
             For Each sIPAddress As String In ar
                 Dim dictCommands As New Dictionary(Of String, Object)
@@ -505,15 +505,15 @@ Public Class WelsaLio
                                     End If
                                 Next
                             Case "CHECKEVERYMINUTES"
-                                If kvp.Value < LowestPingMinutes Then LowestPingMinutes = kvp.Value
+                                If kvp.Value < LowestCheckEveryMinutes Then LowestCheckEveryMinutes = kvp.Value
                         End Select
                     Next
                 End If
             Next
-            If LowestPingMinutes <> 9999999L Then
+            If LowestCheckEveryMinutes <> 9999999L Then
                 'at least one value found in enterprise
-                If LowestPingMinutes < 1 Then LowestPingMinutes = 1
-                My.Settings.CheckEveryMinutes = LowestPingMinutes
+                If LowestCheckEveryMinutes < 1 Then LowestCheckEveryMinutes = 1
+                My.Settings.CheckEveryMinutes = LowestCheckEveryMinutes
                 Timer1.Interval = My.Settings.CheckEveryMinutes * 60000
             End If
             If arEntAddr.Count > 0 Then
@@ -783,15 +783,15 @@ Public Class WelsaLio
                         sLine = sLine.Trim
                         If sLine <> "" Then
                             Dim arWork As String() = sLine.Split("|")
-                            Dim WebAddr As String = arWork(0)
+                            Dim PingAddr As String = arWork(0)
                             Dim iWaitSeconds As Long = Long.Parse(arWork(1))
                             Dim sDescription As String = arWork(2)
                             Dim PingResult As Boolean = False
                             Try
-                                PingResult = My.Computer.Network.Ping(WebAddr, iWaitSeconds * 1000)
+                                PingResult = My.Computer.Network.Ping(PingAddr, iWaitSeconds * 1000)
                                 If PingResult = False Then
                                     System.Threading.Thread.Sleep(5000)
-                                    PingResult = My.Computer.Network.Ping(WebAddr, iWaitSeconds * 1000)
+                                    PingResult = My.Computer.Network.Ping(PingAddr, iWaitSeconds * 1000)
                                 End If
                             Catch ex As Exception
                             End Try
@@ -802,7 +802,7 @@ Public Class WelsaLio
                                 oMachineAttribute.UniqueID = "PING " & sDescription
                                 oMachineAttribute.Better = ""
                                 oMachineAttribute.Description = sDescription
-                                oMachineAttribute.DescriptionLong = "Two attempts failed to ping " & WebAddr & " within " & iWaitSeconds & " seconds."
+                                oMachineAttribute.DescriptionLong = "Two attempts failed to ping " & PingAddr & " within " & iWaitSeconds & " seconds."
                                 oMachineAttribute.FlagPerformance = True
                                 oMachineAttribute.Threshold = 0
                                 oMachineAttribute.Value = 0
@@ -817,7 +817,7 @@ Public Class WelsaLio
                                 oMachineAttribute.UniqueID = "PING " & sDescription
                                 oMachineAttribute.Better = ""
                                 oMachineAttribute.Description = sDescription
-                                oMachineAttribute.DescriptionLong = "Pinged " & WebAddr & " within " & iWaitSeconds & " seconds."
+                                oMachineAttribute.DescriptionLong = "Pinged " & PingAddr & " within " & iWaitSeconds & " seconds."
                                 oMachineAttribute.FlagPerformance = True
                                 oMachineAttribute.Threshold = 0
                                 oMachineAttribute.Value = 100
