@@ -63,7 +63,7 @@ Public Class MachineInformation
         End Try
 
         Try
-            'STEP: CPU Utilization
+            ' CPU utilization
             Dim numProcs As Long = CPU.Processors.Count
             Dim sumTemp As Long = 0
             For Each proc As DalbeTix.MachineInformation.Processor In CPU.Processors
@@ -116,7 +116,7 @@ Public Class MachineInformation
         Catch ex As Exception
         End Try
 
-        'STEP: machine attributes
+        ' Thermal zones
         ctr = 0
         For Each tz As DalbeTix.MachineInformation.ThermalZone In Me.ThermalZones
             Try
@@ -194,7 +194,7 @@ Public Class MachineInformation
             End Try
         Next
 
-        'STEP: fans
+        ' Fans
         ctr = 0
         For Each fan As DalbeTix.MachineInformation.clsFan In Me.Fans
             Try
@@ -226,7 +226,7 @@ Public Class MachineInformation
             End Try
         Next
 
-        'STEP: network
+        ' Network
         Try
             ctr = 0
             Dim nics() As System.Net.NetworkInformation.NetworkInterface = System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
@@ -364,7 +364,7 @@ Public Class MachineInformation
             End Try
         Next
 
-        'STEP: final conversion of attributes where necessary    
+        ' Final conversion of attributes where necessary
         For Each a As DalbeTix.MachineInformation.MachineAttribute In Me.Attributes
             ' Value and Threshold are both Byte, so with a threshold of 0 only a value of exactly
             ' 0 is flagged: no CPU or RAM left, a fan not reporting OK, a failed gateway ping, an
