@@ -6,7 +6,7 @@
 # find each other through the host name and nothing leaves loopback.
 set -euo pipefail
 cd "$(dirname "$0")"
-out=$PWD/001_DalbeTix/src/bin/Debug/net48
+out=$PWD/DalbeTix/src/bin/Debug/net48
 if [ "$(ip netns identify)" != selnevik ]; then
   ip netns add selnevik 2>/dev/null || true
   ip netns exec selnevik ip link set lo up
