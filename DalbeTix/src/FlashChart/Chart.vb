@@ -394,7 +394,7 @@ Public Class Chart
         Using stream
             bin = New IO.BinaryReader(stream)
             ' CInt limits this to files under 2,147,483,647 bytes, and larger lengths throw.
-            ' Base64 turns every 3 bytes into 4 characters, so 3 bytes become 4 characters.
+            ' Base64 turns every 3 bytes into 4 characters.
             Dim bytes As Byte() = bin.ReadBytes(CInt(stream.Length))
             bin.Close()
             Return Convert.ToBase64String(bytes)
