@@ -263,6 +263,8 @@ Public Class ServiceTests
             Assert.True(WaitFor(Function() Items(mails).Length = 1))
             Assert.Contains("ALARM MESSAGE PRE-FAILURE", Items(mails)(0))
             Assert.Contains("Physical drive 0 attribute 10 Spin Retry Count PRE-FAILURE", Items(mails)(0))
+            ' The first alarm is done with (its machine's changed flag cleared) before the next change.
+            Assert.True(WaitFor(Function() Field(svc, "colAlarmMachines").Count = 0))
 
             My.Settings.AlarmOnNoContact = True
             My.Settings.NoContactAlarmMinutes = 0
