@@ -43,12 +43,16 @@ Public Class ClientTests
         Assert.Equal(5, frm.ilSmallImages.Images.Count)
         Assert.Equal(16, frm.Icon.Width)
         ' In the tray the window is hidden; Restore, a double-click on the icon and a click on the balloon bring it back.
+        ' The tray still counts a hidden icon's window (Mono's is a Form) as shown, so the next minimise docks a new one.
+        Dim frmTrayIcon As Form = Field(frm.NotifyIcon1, "window")
         For Each sHandler As String In {"RestoreToolStripMenuItem_Click", "NotifyIcon1_DoubleClick", "NotifyIcon1_BalloonTipClicked"}
             frm.Hide()
             frm.NotifyIcon1.Visible = True
+            Dim hTrayIcon As IntPtr = frmTrayIcon.Handle
             Invoke(frm, sHandler, Nothing, EventArgs.Empty)
             Assert.True(frm.Visible)
             Assert.False(frm.NotifyIcon1.Visible)
+            Assert.NotEqual(hTrayIcon, frmTrayIcon.Handle)
             Assert.Equal(FormWindowState.Normal, frm.WindowState)
         Next
         frm.Hide()

@@ -787,7 +787,7 @@ Partial Public Class frmSelneVikMain
             ' and hides only a window on screen: the window manager restores and activates it, then it is hidden.
             Me.Activate()
             Dim dtUntil As Date = Now.AddSeconds(3)
-            Do While Me.Visible AndAlso Form.ActiveForm IsNot Me AndAlso Now < dtUntil
+            Do While Me.Visible AndAlso (Me.WindowState = FormWindowState.Minimized OrElse Form.ActiveForm IsNot Me) AndAlso Now < dtUntil
                 Application.DoEvents()
             Loop
             Me.Hide()
@@ -802,11 +802,13 @@ Partial Public Class frmSelneVikMain
         Me.WindowState = FormWindowState.Normal
         Me.Show()
         NotifyIcon1.Visible = False
+        RecreateTrayIconWindow()
     End Sub
     Private Sub RestoreToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RestoreToolStripMenuItem.Click
         Me.WindowState = FormWindowState.Normal
         Me.Show()
         NotifyIcon1.Visible = False
+        RecreateTrayIconWindow()
     End Sub
     Private Sub ExitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
@@ -818,6 +820,15 @@ Partial Public Class frmSelneVikMain
         Me.WindowState = FormWindowState.Normal
         Me.Show()
         NotifyIcon1.Visible = False
+        RecreateTrayIconWindow()
+    End Sub
+    Private Sub RecreateTrayIconWindow()
+        ' Under Mono the tray icon is a window that Mono unmaps itself when the icon is hidden; the tray still counts it
+        ' as shown and ignores the same window's next dock, so the icon would not come back. A new window docks anew.
+        Dim frmTrayIcon As Form = TryCast(GetType(NotifyIcon).GetField("window", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(NotifyIcon1), Form)
+        If frmTrayIcon IsNot Nothing Then
+            GetType(Control).GetMethod("RecreateHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmTrayIcon, Nothing)
+        End If
     End Sub
     Private Sub PreferencesToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreferencesToolStripMenuItem1.Click
         'Send a command to the service for its current settings,
